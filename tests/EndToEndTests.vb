@@ -1,7 +1,3 @@
-Imports System.Collections.Concurrent
-Imports System.Diagnostics
-Imports System.IO
-
 ' Starts the real program as its users do, with the meter stand-in (stubs/meter) on a pseudo
 ' terminal in a temporary working folder, and reads what it logs there.
 Public Class EndToEndTests
