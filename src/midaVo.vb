@@ -144,8 +144,8 @@ Public Class midaVo
                         My.Computer.FileSystem.WriteAllBytes(sOutputFile & ".log", bytContent, True)
                     End If
                     sInputBuffer &= sTemp
-                    sInputBuffer.Replace(vbCrLf, vbLf)
-                    sInputBuffer.Replace(vbCr, vbLf)
+                    sInputBuffer = sInputBuffer.Replace(vbCrLf, vbLf)
+                    sInputBuffer = sInputBuffer.Replace(vbCr, vbLf)
                 End If
             End If
         Catch ex As Exception
@@ -182,12 +182,12 @@ Public Class midaVo
         If sInputBuffer.Length > 0 Then
             Dim idx As Integer = InStr(sInputBuffer, vbLf)
             If idx > 0 Then
-                ' InStr gives the 1-based position of the line feed, so taking idx - 2 characters
-                ' drops both the carriage return and the line feed. For "ABCDE" plus CR LF, idx is
-                ' 7 and Sentence is "ABCDE". A line of four characters or fewer is still removed
-                ' from the buffer but returns False, which ends the parsing loop in ReadStream
-                ' until the next tick.
-                Sentence = sInputBuffer.Substring(0, idx - 2)
+                ' InStr gives the 1-based position of the line feed, so taking idx - 1 characters
+                ' drops the line feed, which ReadStream has put in place of each CR LF or bare CR.
+                ' For "ABCDE" plus LF, idx is 6 and Sentence is "ABCDE". A line of four characters
+                ' or fewer is still removed from the buffer but returns False, which ends the
+                ' parsing loop in ReadStream until the next tick.
+                Sentence = sInputBuffer.Substring(0, idx - 1)
                 If sInputBuffer.Length >= idx + 1 Then
                     sInputBuffer = sInputBuffer.Substring(idx)
                 Else

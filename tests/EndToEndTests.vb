@@ -44,8 +44,8 @@ Public Class EndToEndTests
     End Function
 
     ' The stand-in prints each line that it receives on standard error.
-    Private Sub StartMeter(port As String)
-        Dim meter = Start(New ProcessStartInfo("bash", """" & Path.Combine(Stubs, "meter") & """ " & port & " readings.txt") With {
+    Private Sub StartMeter(port As String, Optional ending As String = "")
+        Dim meter = Start(New ProcessStartInfo("bash", """" & Path.Combine(Stubs, "meter") & """ " & port & " readings.txt " & ending) With {
             .RedirectStandardError = True})
         AddHandler meter.ErrorDataReceived, Sub(sender, e) If e.Data IsNot Nothing Then MeterGot.Enqueue(e.Data)
         meter.BeginErrorReadLine()
@@ -68,7 +68,7 @@ Public Class EndToEndTests
         Assert.True(condition(), "timed out")
     End Sub
 
-    Private Sub AssertLogged()
+    Private Sub AssertLogged(Optional eol As String = vbCrLf)
         WaitFor(Function() CsvRows().Length = 1 + Readings.Length)
         Dim rows = CsvRows().Select(Function(r) String.Join(",", r.Split(","c).Skip(2))).ToArray()
         Assert.Equal({
@@ -81,7 +81,7 @@ Public Class EndToEndTests
             "+2.2000E+6,OHMS,2.2000,MΩ ,,,,"}, rows)
         Dim log = File.ReadAllText(LogFiles().Single(Function(f) f.EndsWith(".log")), Text.Encoding.ASCII)
         Assert.StartsWith("FLUKE", log)
-        Assert.Contains(String.Join(vbCrLf, Readings) & vbCrLf, log)
+        Assert.Contains(String.Join(eol, Readings) & eol, log)
         Assert.Equal({"*IDN?", "FORMAT 2"}, MeterGot.ToArray())
     End Sub
 
@@ -90,6 +90,13 @@ Public Class EndToEndTests
         StartMeter("COM5")
         StartMidaVo("COM5")
         AssertLogged()
+    End Sub
+
+    <Fact>
+    Public Sub ReadsLinesEndedByABareCarriageReturn()
+        StartMeter("COM6", "cr")
+        StartMidaVo("COM6")
+        AssertLogged(vbCr)
     End Sub
 
     <Fact>
