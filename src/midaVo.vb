@@ -28,10 +28,10 @@ Public Class midaVo
             ElseIf Arg.StartsWith("N") Then : Logging = False
             ElseIf Arg.StartsWith("D") Then
                 BackColor = Color.Black
-                lblUnit1.ForeColor = Color.FromArgb(CType(0, Byte), CType(255, Byte), CType(176, Byte))
-                lblUnit2.ForeColor = Color.FromArgb(CType(0, Byte), CType(255, Byte), CType(176, Byte))
-                lblValue1.ForeColor = Color.FromArgb(CType(0, Byte), CType(255, Byte), CType(176, Byte))
-                lblValue2.ForeColor = Color.FromArgb(CType(0, Byte), CType(255, Byte), CType(176, Byte))
+                lblUnit1.ForeColor = Color.FromArgb(0, 255, 176)
+                lblUnit2.ForeColor = Color.FromArgb(0, 255, 176)
+                lblValue1.ForeColor = Color.FromArgb(0, 255, 176)
+                lblValue2.ForeColor = Color.FromArgb(0, 255, 176)
             End If
         Next
         If cmdCom <> "" Then
