@@ -126,7 +126,6 @@ Public Class midaVo
         End Try
     End Sub
     Private Sub ReadStream()
-        Dim sTemp As String = ""
         Dim iNoOfBytes As Integer
         Try
             If ioSerialPort.IsOpen = False Then
@@ -139,11 +138,10 @@ Public Class midaVo
                 Dim bytContent(iNoOfBytes - 1) As Byte
                 ioSerialPort.Encoding = encode
                 If (ioSerialPort.Read(bytContent, 0, iNoOfBytes)) > 0 Then
-                    sTemp = System.Text.Encoding.Default.GetString(bytContent)
                     If Logging Then
                         My.Computer.FileSystem.WriteAllBytes(sOutputFile & ".log", bytContent, True)
                     End If
-                    sInputBuffer &= sTemp
+                    sInputBuffer &= System.Text.Encoding.Default.GetString(bytContent)
                     sInputBuffer = sInputBuffer.Replace(vbCrLf, vbLf)
                     sInputBuffer = sInputBuffer.Replace(vbCr, vbLf)
                 End If
