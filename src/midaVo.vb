@@ -279,19 +279,19 @@ Public Class midaVo
             Me.lblUnit1.Top = Me.lblValue1.Top + Me.lblValue1.Height * 0.2
             Me.lblUnit1.Width = Me.lblValue1.Width * 0.3
             Me.lblUnit1.Height = Me.lblValue1.Height * 0.6
-            lblUnit1.Font = New Font(lblUnit1.Font.Name, Me.lblValue1.Width * 0.045) ' Font Changed
+            lblUnit1.Font = New Font(lblUnit1.Font.Name, Me.lblValue1.Width * 0.045)
 
             Me.lblValue2.Top = Me.ClientSize.Height * 0.03
             Me.lblValue2.Width = Me.lblValue1.Width * 0.5
             Me.lblValue2.Height = Me.lblValue1.Height * 0.5
             Me.lblValue2.Left = Me.ClientSize.Width * 0.4
-            Me.lblValue2.Font = New Font(Me.lblValue2.Font.Name, Me.lblValue2.Width * 0.24) ' Font Changed
+            Me.lblValue2.Font = New Font(Me.lblValue2.Font.Name, Me.lblValue2.Width * 0.24)
 
             Me.lblUnit2.Left = Me.lblValue2.Left + Me.lblValue2.Width * 0.92
             Me.lblUnit2.Top = Me.lblValue2.Top + Me.lblValue2.Height * 0.2
             Me.lblUnit2.Width = Me.lblValue2.Width * 0.3
             Me.lblUnit2.Height = Me.lblValue2.Height * 0.6
-            lblUnit2.Font = New Font(lblUnit2.Font.Name, Me.lblValue2.Width * 0.045) ' Font Changed
+            lblUnit2.Font = New Font(lblUnit2.Font.Name, Me.lblValue2.Width * 0.045)
         End If
     End Sub
 
